@@ -3,6 +3,7 @@ Imports System.Web.UI
 Namespace ASP
     Public Class admin_encryptionkeys_keyrotation1_aspx
         Inherits Global.admin_encryptionkeys_keyrotation1
+        Implements IRequiresSessionState
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/admin/encryptionkeys/keyrotation1.aspx"
