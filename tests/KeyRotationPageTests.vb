@@ -32,8 +32,10 @@ Public Class KeyRotationPageTests
 
     <Fact>
     Public Sub UserWithoutTheRoleIsRedirected()
-        Dim response As HttpResponseMessage = Site.SignIn("someone").GetAsync(PagePath).Result
-        Assert.Equal("/error/nonsecurityadmin.aspx", response.Headers.Location.OriginalString)
+        Dim client As HttpClient = Site.SignIn("someone")
+        For Each path As String In {PagePath, "/admin/encryptionkeys/maintenancemode.aspx"}
+            Assert.Equal("/error/nonsecurityadmin.aspx", client.GetAsync(path).Result.Headers.Location.OriginalString)
+        Next
     End Sub
 
     <Fact>
