@@ -12,10 +12,11 @@ Public Class MaintenanceModeTests
 
     ' Posts the page back as a browser does, with its hidden fields and the checkbox's value.
     Private Function PostBack(ByVal page As String, ByVal eventTarget As String, ByVal boxTicked As Boolean) As HttpResponseMessage
-        Dim fields As New Dictionary(Of String, String) From {{"__EVENTTARGET", eventTarget}}
+        Dim fields As New Dictionary(Of String, String)
         For Each hidden As Match In Regex.Matches(page, "<input type=""hidden"" name=""(\w+)"" id=""\w+"" value=""([^""]*)""")
-            If hidden.Groups(1).Value <> "__EVENTTARGET" Then fields(hidden.Groups(1).Value) = WebUtility.HtmlDecode(hidden.Groups(2).Value)
+            fields(hidden.Groups(1).Value) = WebUtility.HtmlDecode(hidden.Groups(2).Value)
         Next
+        fields("__EVENTTARGET") = eventTarget
         If boxTicked Then fields("IAgreeCheckbox") = "on"
         Return Admin.PostAsync(PagePath, New FormUrlEncodedContent(fields)).Result
     End Function
